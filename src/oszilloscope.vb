@@ -36,7 +36,7 @@ Public Class oszilloscope
     Private refreshtime As Integer = 250
     <Category("Behavior")> _
       <Description("Wiederholrate in ms des Scopes (Min:10 / Max:10000")> _
-      <DefaultValue(1000)> _
+      <DefaultValue(250)> _
     Public Property RefreshingTime() As Integer
         Get
             Return refreshtime
@@ -63,7 +63,7 @@ Public Class oszilloscope
     Private mm_show_minima_line As Boolean = True
     <Description("Gibt an ob die Maxima Linie gezeigt werden soll")> _
      <Category("Behavior")> _
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
     Public Property Show_Maxima_Line() As Boolean
         Get
             Return mm_show_maxima_line
@@ -75,7 +75,7 @@ Public Class oszilloscope
     End Property
     <Category("Behavior")> _
      <Description("Linie welche das Soll Maxima anzeigt")> _
-    <DefaultValue(255)> _
+    <DefaultValue(245)> _
     Public Property Maxima_line() As Integer
         Get
             Return mm_maxima_height
@@ -94,7 +94,7 @@ Public Class oszilloscope
         End Set
     End Property
     Private mm_show_maxima_line As Boolean = True
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
     <Description("Gibt an ob die Center Linie gezeigt werden soll")> _
      <Category("Behavior")> _
     Public Property Show_Center_Line() As Boolean
@@ -105,7 +105,7 @@ Public Class oszilloscope
             mm_show_center_line = value
         End Set
     End Property
-    <DefaultValue(255)> _
+    <DefaultValue(127)> _
     <Description("Mittellinien Höhenwert")> _
     <Category("Behavior")> _
     Public Property Center_line() As Integer
@@ -124,7 +124,7 @@ Public Class oszilloscope
         End Set
     End Property
     Private mm_show_center_line As Boolean = True
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
      <DescriptionAttribute("Gibt an ob die Minima Linie gezeigt werden soll")> _
      <Category("Behavior")> _
     Public Property Show_Minima_Line() As Boolean
@@ -136,7 +136,7 @@ Public Class oszilloscope
         End Set
     End Property
     <Category("Behavior")> _
-    <DefaultValue(255)> _
+    <DefaultValue(10)> _
     <Description("Linie welche das Soll Minima anzeigt")> _
     Public Property Minima_line() As Integer
         Get
@@ -154,7 +154,7 @@ Public Class oszilloscope
         End Set
     End Property
     Private mm_show_middle_line As Boolean = True
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
     <Description("Gibt an ob der Mittelwert von Min/Max als Linie gezeigt werden soll")> _
      <Category("Behavior")> _
     Public Property Show_middle_Line() As Boolean

@@ -49,6 +49,10 @@ Public Class OszilloscopeTests
         Next
         AssertRow(bmp, 55, Orange)
         AssertRow(bmp, 155, Color.Aqua)
+        ' The designer writes a flag turned off into the host's form code.
+        For Each name In {"Show_Maxima_Line", "Show_Center_Line", "Show_Minima_Line", "Show_middle_Line"}
+            Assert.True(ComponentModel.TypeDescriptor.GetProperties(scope)(name).ShouldSerializeValue(scope), name)
+        Next
     End Sub
 
     <Fact>
