@@ -81,10 +81,10 @@ Public Class oszilloscope
             Return mm_maxima_height
         End Get
         Set(ByVal Value As Integer)
-            ' The value is clamped to 0..Height as it is when set. A later resize does not
-            ' re-clamp it, although the drawing scales it by Height / Maximum_value.
-            If Value > Me.Height Then
-                mm_maxima_height = Me.Height
+            ' The value is clamped to 0..Maximum_value as it is when set. A later change of
+            ' Maximum_value does not re-clamp it.
+            If Value > value_max Then
+                mm_maxima_height = value_max
             ElseIf Value < 0 Then
                 mm_maxima_height = 0
             Else
@@ -113,8 +113,8 @@ Public Class oszilloscope
             Return mm_centerline_height
         End Get
         Set(ByVal Value As Integer)
-            If Value > Me.Height Then
-                mm_centerline_height = Me.Height
+            If Value > value_max Then
+                mm_centerline_height = value_max
             ElseIf Value < 0 Then
                 mm_centerline_height = 0
             Else
@@ -143,8 +143,8 @@ Public Class oszilloscope
             Return mm_minima_height
         End Get
         Set(ByVal Value As Integer)
-            If Value > Me.Height Then
-                mm_minima_height = Me.Height
+            If Value > value_max Then
+                mm_minima_height = value_max
             ElseIf Value < 0 Then
                 mm_minima_height = 0
             Else
@@ -262,9 +262,9 @@ Public Class oszilloscope
             Return mm_signal_max
         End Get
         Set(ByVal value As Integer)
-            ' The value is clamped to 0..Height, not to Maximum_value.
-            If value > Me.Height Then
-                mm_signal_max = Me.Height
+            ' The value is clamped to 0..Maximum_value, the top of the scale.
+            If value > value_max Then
+                mm_signal_max = value_max
             ElseIf value < 0 Then
                 mm_signal_max = 0
             Else
@@ -279,8 +279,8 @@ Public Class oszilloscope
             Return mm_signal_min
         End Get
         Set(ByVal value As Integer)
-            If value > Me.Height Then
-                mm_signal_min = Me.Height
+            If value > value_max Then
+                mm_signal_min = value_max
             ElseIf value < 0 Then
                 mm_signal_min = 0
             Else

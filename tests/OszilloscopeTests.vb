@@ -94,7 +94,7 @@ Public Class OszilloscopeTests
     End Sub
 
     <Fact>
-    Public Sub LevelsAreKeptWithinZeroToHeight()
+    Public Sub LevelsAreKeptWithinZeroToMaximumValue()
         Dim scope As New oszilloscope()
         scope.Maxima_line = 300
         scope.Center_line = 300
@@ -108,6 +108,13 @@ Public Class OszilloscopeTests
         scope.Signal_max_Value = -5
         scope.Signal_min_Value = -5
         Assert.Equal({0, 0, 0, 0, 0}, {scope.Maxima_line, scope.Center_line, scope.Minima_line, scope.Signal_max_Value, scope.Signal_min_Value})
+        scope.Maximum_value = 510
+        scope.Maxima_line = 400
+        scope.Center_line = 400
+        scope.Minima_line = 400
+        scope.Signal_max_Value = 400
+        scope.Signal_min_Value = 400
+        Assert.Equal({400, 400, 400, 400, 400}, {scope.Maxima_line, scope.Center_line, scope.Minima_line, scope.Signal_max_Value, scope.Signal_min_Value})
     End Sub
 
     <Fact>
