@@ -1,6 +1,3 @@
-Imports ClassLibrary1
-Imports System.Diagnostics
-
 Public Class OszilloscopeTests
     ' Rows on the default 255 x 255 surface with Maximum_value 255: row = 255 - level.
     Private Shared ReadOnly Orange As Color = Color.FromArgb(255, 128, 0)
