@@ -332,13 +332,12 @@ Public Class oszilloscope
     Private sigmin_pixel_pos As Integer
     Private sigmax_pixel_pos As Integer
     Private sigmid_pixel_pos As Integer
-    Private tempdbl As Double
     Private tempint As Integer
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         ' The base paint runs first, so background and image lie under the lines.
         MyBase.OnPaint(e)
         'Berechnung der Anzuzeigenden größen
-        valuepixelstep = CDbl(Me.Height) / CDbl(value_max)
+        valuepixelstep = Me.Height / value_max
         ' In oszilloscope mode nothing is drawn beyond the base PictureBox paint.
         Select Case workmode
             Case oszimodus.minmaxdrawing
