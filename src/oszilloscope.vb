@@ -332,7 +332,7 @@ Public Class oszilloscope
     Private sigmin_pixel_pos As Integer
     Private sigmax_pixel_pos As Integer
     Private sigmid_pixel_pos As Integer
-    Private tempint As Integer
+    Private mm_signal_middle As Integer
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         ' The base paint runs first, so background and image lie under the lines.
         MyBase.OnPaint(e)
@@ -366,11 +366,11 @@ Public Class oszilloscope
                     ' This is the midpoint of min and max, rounded by CInt with banker's rounding.
                     ' Example: max 200 and min 100 give 200 - 50 = 150. Max 201 and min 100 give
                     ' 201 - CInt(50.5) = 201 - 50 = 151.
-                    tempint = (mm_signal_max - CInt((mm_signal_max - mm_signal_min) / 2))
-                    If tempint < 0 Then
-                        tempint = tempint * -1
+                    mm_signal_middle = (mm_signal_max - CInt((mm_signal_max - mm_signal_min) / 2))
+                    If mm_signal_middle < 0 Then
+                        mm_signal_middle = mm_signal_middle * -1
                     End If
-                    sigmid_pixel_pos = Me.Height - CInt(tempint * valuepixelstep)
+                    sigmid_pixel_pos = Me.Height - CInt(mm_signal_middle * valuepixelstep)
                     e.Graphics.DrawLine(mm_signal_middle_pen, 0, sigmid_pixel_pos, Me.Width, sigmid_pixel_pos)
                 End If
         End Select
